@@ -190,8 +190,8 @@ Partial Public Class BintoText
             While BinReader.PeekChar <> -1
                 Decodebuffer = BinReader.ReadBytes(2)
 
-                ' This reuses TotalCharacters, so after the loop it holds the last length entry,
-                ' not the text size.
+                ' This reuses TotalCharacters, so after the loop it holds the last length entry;
+                ' the table's offset stays in e10.
                 TotalCharacters = Decodebuffer(0) * 256 + Decodebuffer(1)
                 Decodearray.Add(TotalCharacters)
 
@@ -295,7 +295,7 @@ Partial Public Class BintoText
                 BinReaderclose = 1
             End If
             ' Appends the trailing two-byte words to the hex view, four hex digits each.
-            BinReader.BaseStream.Seek(TotalCharacters + 7, SeekOrigin.Begin)
+            BinReader.BaseStream.Seek(e10, SeekOrigin.Begin)
             While BinReader.PeekChar <> -1
                 Decodebuffer = BinReader.ReadBytes(2)
 

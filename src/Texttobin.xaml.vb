@@ -126,7 +126,7 @@ Partial Public Class TexttoBin
                 Dim stringcahe As String
                 ' Values are stored as two bytes, high first: Hex(300) is "12C", padded to "012C",
                 ' written as 01 2C.
-                stringcache = Encodemake2byte(Hex(INTextBox.LineCount))
+                stringcache = Encodemake2byte(Hex(EncodeStrings.Count))
                 binwriter.Write(CByte(&H0))
                 binwriter.Write(CByte(&H0))
                 Dim strang1 As Integer
@@ -303,8 +303,7 @@ Partial Public Class TexttoBin
             Encodebinarray.AppendFormat("{0:X2}", &H0)
             Encodebinarray.AppendFormat("{0:X2}", &H0)
             Encodebinarray.Append(" ")
-            ' The preview takes the line count from the parsed lines, while the saved header takes
-            ' it from INTextBox.LineCount.
+            ' The preview and the saved header both take the line count from the parsed lines.
             Encodebinarray.AppendFormat("{0:X4}", EncodeStrings.Count)
             Encodebinarray.Append(" ")
             If UTF16.IsChecked = True Then
