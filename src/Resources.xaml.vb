@@ -223,17 +223,19 @@ Class Resources
                 ResoursePreview.Add(TempArray)
             Next
 
-            For d As Integer = 0 To ResTrans.GetUpperBound(1)
+            If DataGridResources.Columns.Count < 2 Then
+                For d As Integer = 0 To ResTrans.GetUpperBound(1)
 
-                Dim column1 As New System.Windows.Controls.DataGridTextColumn
-                column1.Header = ResTrans(0, d)
-                ' Each row is a String array, so column d binds to index d: 0 is the input and 1
-                ' the translation.
-                column1.Binding = New System.Windows.Data.Binding("[" & d.ToString & "]")
-                column1.ElementStyle = Resources("myElementStyle")
-                DataGridResources.Columns.Add(column1)
+                    Dim column1 As New System.Windows.Controls.DataGridTextColumn
+                    column1.Header = ResTrans(0, d)
+                    ' Each row is a String array, so column d binds to index d: 0 is the input and
+                    ' 1 the translation.
+                    column1.Binding = New System.Windows.Data.Binding("[" & d.ToString & "]")
+                    column1.ElementStyle = Resources("myElementStyle")
+                    DataGridResources.Columns.Add(column1)
 
-            Next
+                Next
+            End If
 
             LBStatus.Content = "Res File Open Successfully"
             PBarPrView.Visibility = Visibility.Hidden
@@ -464,7 +466,9 @@ Class Resources
                 End If
                 If ExitTrue = True Then
                     ' Moving the counter to its last value ends the loop after this pass. The
-                    ' current string and the ones after it are not added.
+                    ' current string and the ones after it are not added, so they are counted as
+                    ' skipped.
+                    Rescalc1 = Rescalc1 + ResStringsTrans.Count - ej
                     ej = ResStringsTrans.Count - 1
                     ExitTrue = False
                     CheckResult = False

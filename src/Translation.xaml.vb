@@ -185,7 +185,7 @@ Class Translation
             BinReader.Close()
             ' Row 0, which holds the labels, is skipped. Each record becomes a two-element array:
             ' index 0 is the source text and index 1 is the translation.
-            For mdata = 1 To mt
+            For mdata = 1 To mt - 1
                 ReDim xstr(malltext.GetUpperBound(1))
                 For mi = 0 To malltext.GetUpperBound(1)
                     xstr(mi) = malltext(mdata, mi)
@@ -286,6 +286,7 @@ Class Translation
             ExitSub = False
             SaveNotTrans.Visibility = Windows.Visibility.Hidden
             TextFileSave.IsEnabled = False
+            ResoursePreview.Clear()
 
             ResOpenFile(OpenFileDialog1.FileName)
             If ExitSub Then
