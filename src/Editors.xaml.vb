@@ -456,7 +456,8 @@ Public Partial Class Editors
                         TextBox1.Visibility = Windows.Visibility.Visible
                         ' Replace strips the key and one following space, and the save path cuts
                         ' at the same length. Setting Text can raise TextChanged, which rebuilds
-                        ' MFstring from the lines read so far before this slot's label is set.
+                        ' MFstring from the lines read so far before this slot's label is set, so
+                        ' the preview is rebuilt once more when reading ends.
                         TextBox1.Text = Encoderead.Replace("MIDlet-Name: ", "")
                         LB1.Visibility = Windows.Visibility.Visible
                         LB1.Content = "MIDlet-Name:"
@@ -551,7 +552,7 @@ Public Partial Class Editors
                 MFStatus.Visibility = Windows.Visibility.Hidden
             End While
             txtReader.Close()
-            MFPreview.Text = MFstring.ToString.TrimEnd()
+            TextBoxDelete_TextChanged(Nothing, Nothing)
             LBStatus.Content = "Manifest File Opened Successfuly"
             MFSave.IsEnabled = True
         Catch ex As Exception
