@@ -224,6 +224,7 @@ Public Class ClassEditor
         MethodC = Nothing
         remainingbuff = Nothing
         LocletCount = 0
+        LocletBox.Text = ""
 
         ConstentIndex = 0
         FieldIndex = 0
@@ -998,10 +999,6 @@ Public Class ClassEditor
                         ConstentIndex += 1
 
                     Next
-                    For Each bt As Byte In Decodebuffer
-                        ConstantPool(ConstentIndex) = bt
-                        ConstentIndex += 1
-                    Next
                     strlength += 2
                     NameINDEX = String.Empty
 
@@ -1255,7 +1252,6 @@ Public Class ClassEditor
                     strlength += TagNo1
 
 
-                    TagNo = CLng((Decodebuffer(Strg) * 256) + Decodebuffer(1))
                     PBarIn.Value = strlength
                 Next
             Next
@@ -1346,7 +1342,6 @@ Public Class ClassEditor
                     strlength += TagNo1
 
 
-                    TagNo = CLng((Decodebuffer(Strg) * 256) + Decodebuffer(1))
                     PBarIn.Value = strlength
                 Next
                 PBarIn.Value = strlength
@@ -1623,19 +1618,19 @@ Public Class ClassEditor
                     End If
                     k = 0
                 ElseIf nextbuff = 15 Then
-                    For k = 0 To 3 Step 1
-                        binwriter.Write(ConstantPool(readbuff))
-                        readbuff = readbuff + 1
-                    Next
-                    k = 0
-                ElseIf nextbuff = 16 Then
                     For k = 0 To 2 Step 1
                         binwriter.Write(ConstantPool(readbuff))
                         readbuff = readbuff + 1
                     Next
                     k = 0
+                ElseIf nextbuff = 16 Then
+                    For k = 0 To 1 Step 1
+                        binwriter.Write(ConstantPool(readbuff))
+                        readbuff = readbuff + 1
+                    Next
+                    k = 0
                 ElseIf nextbuff = 18 Then
-                    For k = 0 To 4 Step 1
+                    For k = 0 To 3 Step 1
                         binwriter.Write(ConstantPool(readbuff))
                         readbuff = readbuff + 1
                     Next
@@ -1881,9 +1876,11 @@ Public Class ClassEditor
         ReadingBuff = 0
         NumberofMethod = 0
         Dim hg As Long
-        ' The walk ends only when ReadingBuff lands exactly on MethodIndex, the count of method
-        ' bytes stored by ClassOpenFun. Any wrong operand size below leaves it out of step.
-        Do While FoundLet = False
+        ' The walk ends when ReadingBuff lands exactly on MethodIndex, the count of method bytes
+        ' stored by ClassOpenFun, checked before each method and after each attribute, so a class
+        ' with no methods or a last method with no attributes ends too. Any wrong operand size
+        ' below leaves it out of step.
+        Do While FoundLet = False And ReadingBuff <> MethodIndex
             NumberofMethod = NumberofMethod + 1
             System.Windows.Forms.Application.DoEvents()
             ' The first three reads skip access flags, name index and descriptor index. The fourth
@@ -2151,11 +2148,11 @@ Public Class ClassEditor
                         Dim jk As Byte = MethodC(ReadingBuff)
 
                         If jk = &H84 Then
-                            ReadingBuff += 4
+                            ReadingBuff += 5
 
                         Else
 
-                            ReadingBuff += 2
+                            ReadingBuff += 3
                         End If
 
 
@@ -2198,9 +2195,9 @@ Public Class ClassEditor
     ''' <summary>
     ''' Turns the pool index of a Class constant into a name. The walk over ConstantPool tracks the
     ''' pool index in ReadingM, with 2 added for Long and Double. At the Class entry it reads the
-    ''' name index into ReadingM1, then keeps walking. Each UTF8 entry passed after that takes the
-    ''' next ArrayUTF row in turn. The walk stops at the UTF8 entry whose index equals ReadingM1,
-    ''' and strg holds the row taken there.
+    ''' name index into ReadingM1, then keeps walking. Every UTF8 entry passed, before or after
+    ''' that, counts in UTFCount, so each one after it takes its own ArrayUTF row. The walk stops at
+    ''' the UTF8 entry whose index equals ReadingM1, and strg holds the row taken there.
     ''' </summary>
     Private Function CheckthisClass(ByVal Input As String) As String
         Dim ReadingBuff As Long
@@ -2263,10 +2260,11 @@ Public Class ClassEditor
                         Dim TagNo1 As Integer = ConstantPool(ReadingBuff) * 256 + ConstantPool(ReadingBuff + 1)
                         ReadingBuff += 2
                         ReadingBuff += (TagNo1)
+                        UTFCount = UTFCount + 1
 
                     ElseIf NameofLet = 15 Then
 
-                        ReadingBuff += 4
+                        ReadingBuff += 3
                     ElseIf NameofLet = 16 Then
 
                         ReadingBuff += 2
@@ -2339,7 +2337,7 @@ Public Class ClassEditor
 
                 ElseIf NameofLet = 15 Then
 
-                    ReadingBuff += 4
+                    ReadingBuff += 3
                 ElseIf NameofLet = 16 Then
 
                     ReadingBuff += 2
