@@ -508,7 +508,7 @@ Public Class ClassEditor
 
                         NameINDEX = String.Empty
 
-                        TagNo1 += CDec(Decodebuffer(Strg)) * 16777216
+                        TagNo1 = CDec(Decodebuffer(Strg)) * 16777216
                         TagNo1 += CDec(Decodebuffer(1)) * 65536
                         TagNo1 += CDec(Decodebuffer(2)) * 256
                         TagNo1 += CDec(Decodebuffer(3))
@@ -523,7 +523,7 @@ Public Class ClassEditor
 
                         NameINDEX = String.Empty
 
-                        TagNo1 += CDec(Decodebuffer(Strg)) * 16777216
+                        TagNo1 = CDec(Decodebuffer(Strg)) * 16777216
                         TagNo1 += CDec(Decodebuffer(1)) * 65536
                         TagNo1 += CDec(Decodebuffer(2)) * 256
                         TagNo1 += CDec(Decodebuffer(3))
@@ -531,7 +531,7 @@ Public Class ClassEditor
                         CPread.Append(" :  ")
                         CPread.Append("Integer ")
                         CPread.Append(":  ")
-                        CPread.Append(TagNo.ToString)
+                        CPread.Append(TagNo1.ToString)
                         CPread.AppendLine()
                     End If
 
@@ -573,7 +573,7 @@ Public Class ClassEditor
 
                         NameINDEX = String.Empty
 
-                        TagNo1 += CDec(Decodebuffer(Strg)) * 16777216
+                        TagNo1 = CDec(Decodebuffer(Strg)) * 16777216
                         TagNo1 += CDec(Decodebuffer(1)) * 65536
                         TagNo1 += CDec(Decodebuffer(2)) * 256
                         TagNo1 += CDec(Decodebuffer(3))
@@ -581,14 +581,14 @@ Public Class ClassEditor
                         CPread.Append(" :  ")
                         CPread.Append("Float ")
                         CPread.Append(":  -")
-                        CPread.Append(TagNo.ToString)
+                        CPread.Append(TagNo1.ToString)
                         CPread.AppendLine()
                     Else
 
 
                         NameINDEX = String.Empty
 
-                        TagNo1 += CDec(Decodebuffer(Strg)) * 16777216
+                        TagNo1 = CDec(Decodebuffer(Strg)) * 16777216
                         TagNo1 += CDec(Decodebuffer(1)) * 65536
                         TagNo1 += CDec(Decodebuffer(2)) * 256
                         TagNo1 += CDec(Decodebuffer(3))
@@ -596,7 +596,7 @@ Public Class ClassEditor
                         CPread.Append(" :  ")
                         CPread.Append("Float ")
                         CPread.Append(":  ")
-                        CPread.Append(TagNo.ToString)
+                        CPread.Append(TagNo1.ToString)
                         CPread.AppendLine()
                     End If
 
@@ -990,7 +990,7 @@ Public Class ClassEditor
                     CPread.Append("MethodType Descriptor ")
                     CPread.Append(":  ")
                     CPread.Append(TagNo)
-
+                    CPread.AppendLine()
                     PBarIn.Value = strlength
                 ElseIf TagNo = 18 Then
                     Decodebuffer = BinReader.ReadBytes(2)
@@ -1356,7 +1356,6 @@ Public Class ClassEditor
             TagNo = (Decodebuffer(Strg) * 256) + Decodebuffer(1)
 
             Gnread.Append("Attr Count : ")
-            Gnread.Append(bIndex)
             Gnread.Append(TagNo)
             Gnread.AppendLine()
 
@@ -2563,6 +2562,9 @@ Public Class ClassEditor
 
                 If tabUnload = True Then
                     ListItems.Items.Clear()
+                    Classedit.IsEnabled = True
+                    PBarIn.Margin = New Thickness(317, 160, 0, 0)
+                    PBarIn.Width = 477
 
                     Exit Sub
                 End If
@@ -2717,7 +2719,7 @@ Public Class ClassEditor
 
     Private Sub UserControl_Unloaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Unloaded
 
-        TabLoad = True
+        tabUnload = True
     End Sub
 
     Private Function SelectItem(ByVal treeView As TreeView, _
