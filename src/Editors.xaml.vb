@@ -703,6 +703,10 @@ Public Partial Class Editors
         LB2.Visibility = Windows.Visibility.Hidden
         LB3.Visibility = Windows.Visibility.Hidden
         LB4.Visibility = Windows.Visibility.Hidden
+        LB1.Content = ""
+        LB2.Content = ""
+        LB3.Content = ""
+        LB4.Content = ""
         LBDelete.Visibility = Windows.Visibility.Hidden
         TextBox1.Visibility = Windows.Visibility.Hidden
         TextBox2.Visibility = Windows.Visibility.Hidden
