@@ -157,7 +157,7 @@ Partial Public Class BintoText
                 ' Writes the UTF-8 text bytes into the hex view, one byte per entry, stopping
                 ' after the byte count.
                 BinReader.BaseStream.Seek(7, SeekOrigin.Begin)
-                While BinReader.PeekChar <> -1
+                While BinReader.BaseStream.Position < BinReader.BaseStream.Length
                     ' DoEvents lets the progress bar repaint while this loop runs on the UI
                     ' thread.
                     System.Windows.Forms.Application.DoEvents()
@@ -209,6 +209,9 @@ Partial Public Class BintoText
 
                 Dim Readvar As FileStream
                 Readvar = New FileStream(DecodeopenFile, FileMode.Open, FileAccess.Read, FileShare.None)
+                ' The text starts after the 7-byte header, which is skipped as bytes, not as
+                ' decoded characters.
+                Readvar.Seek(7, SeekOrigin.Begin)
                 txtReaderclose = 1
                 txtReader = New StreamReader(Readvar, System.Text.Encoding.UTF8)
 
@@ -218,7 +221,9 @@ Partial Public Class BintoText
             If vartype = 1 Then
                 BinReader.BaseStream.Seek(9, SeekOrigin.Begin)
 
-                While BinReader.PeekChar <> -1
+                ' The end of the file is found by position, because PeekChar decodes the next
+                ' bytes as UTF-8 and throws on many UTF-16 code units, such as D5 5C.
+                While BinReader.BaseStream.Position < BinReader.BaseStream.Length
                     System.Windows.Forms.Application.DoEvents()
                     PBarIn.Value = Current
                     If Current = TotalStrings Then
@@ -257,13 +262,6 @@ Partial Public Class BintoText
 
             Else
                 Finalloop = 0
-
-                ' This reads past the 7 header positions so the next Read returns the first stored
-                ' character. The loop step works out to 1.
-                For Innerloop = 0 To 6 Step Finalloop + 1
-                    currentstring = currentstring & ChrW(txtReader.Read())
-
-                Next Innerloop
                 currentstring = ""
                 Finalloop = 0
                 For outerloop = 0 To TotalStrings - 1 Step Finalloop + 1

@@ -231,8 +231,9 @@ Class MergeUClangpk
 					Binread.Append(Encodemake2byte(Hex(CurrentStrings / 2)))
 					Binread.AppendLine(" ")
 
-					' PeekChar returns -1 at end of stream, which ends the loop.
-					While BinReader.PeekChar <> -1
+					' The loop ends at the end of the stream. PeekChar is not used here, because it
+					' decodes the next bytes as UTF-8 and throws on many UTF-16 code units.
+					While BinReader.BaseStream.Position < BinReader.BaseStream.Length
 						' DoEvents keeps the window responsive while a large file is read.
 						System.Windows.Forms.Application.DoEvents()
 						Decodebuffer = BinReader.ReadBytes(2)
@@ -259,7 +260,7 @@ Class MergeUClangpk
 					Binread.AppendLine(" ")
 
 					Dim collector As Integer = 0
-					While BinReader.PeekChar <> -1
+					While BinReader.BaseStream.Position < BinReader.BaseStream.Length
 						System.Windows.Forms.Application.DoEvents()
 						' collector is never reset, so the run of CurrentStrings single bytes is
 						' read only on the first pass. Later passes read only 2-byte units.
