@@ -454,9 +454,9 @@ Class MergeUClangpk
 	Private Sub TextBoxvr_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBoxvr.TextChanged
 
 		' The first TextChanged after LoadTab is swallowed and loadbool is cleared, so the
-		' placeholder text does not enable buttons.
+		' placeholder text does not enable buttons. Later, the placeholder counts as an empty box.
 		If Not loadbool = True Then	' if Not loadbool
-			If TextBoxvr.Text = "" Then
+			If TextBoxvr.Text = "" Or TextBoxvr.Text = "Enter Version Here" Then
 				TextBoxvr.Foreground = Windows.Media.Brushes.Red
 				TextBoxvr.FontWeight = Windows.FontWeights.Bold
 				If Normal.IsChecked = True Then
