@@ -76,9 +76,9 @@ Public Partial Class Editors
     End Function
 
     ''' <summary>
-    ''' Reads a pb, HTML or text file into PBTextBox. With CN checked, the first three decoded
-    ''' characters are dropped before the rest is shown. The language handlers call this again so
-    ''' the same file is re-read under the other rule.
+    ''' Reads a pb, HTML or text file into PBTextBox. With CN checked, the 0x0A byte and the
+    ''' length prefix that PBSave_Click writes are skipped before the rest is shown. The language
+    ''' handlers call this again so the same file is re-read under the other rule.
     ''' </summary>
     Private Function LoadPB(Input As String)
         Try
@@ -97,11 +97,12 @@ Public Partial Class Editors
             txtReader = New StreamReader(s, System.Text.Encoding.UTF8)
             txtReaderclose = 1
             If RBCN.IsChecked = True Then
-                ' Read returns one character code per call. These three calls only skip
-                ' characters, and they count decoded UTF-8 characters, not bytes.
-                Encoderead = txtReader.Read()
-                Encoderead = txtReader.Read()
-                Encoderead = txtReader.Read()
+                ' The StreamReader has read nothing yet, so the CN header is skipped as bytes of
+                ' the FileStream: the 0x0A byte, then the length prefix, whose bytes from 0x80 up
+                ' go on to the next byte.
+                s.ReadByte()
+                Do While s.ReadByte() >= &H80
+                Loop
             End If
             Encoderead = txtReader.ReadToEnd()
             PBstring.Append(Encoderead)
@@ -925,8 +926,8 @@ Public Partial Class Editors
     End Sub
 
     ''' <summary>
-    ''' Switching language reloads the open file, since the CN rule skips three leading characters
-    ''' and EN does not.
+    ''' Switching language reloads the open file, since the CN rule skips the header bytes and EN
+    ''' does not.
     ''' </summary>
     Private Sub RBCN_Checked(sender As Object, e As RoutedEventArgs) Handles RBCN.Checked
         If PBopenFile <> "" Then
