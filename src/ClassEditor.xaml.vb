@@ -907,20 +907,6 @@ Public Class ClassEditor
 
 
                     k1 = k1 + 1
-                    ' A UTF8 entry becomes a string row only when its index equals the next target
-                    ' in StringArray. Targets are matched in the order the String constants were
-                    ' read, one at a time through strgCount.
-                    If strgCount < StringArray.Count Then
-                        If bIndex = StringArray.Item(strgCount) Then
-
-                            PreviewArray(v, 0) = bIndex
-                            PreviewArray(v, 1) = NameINDEX
-                            UTF8StringOnlybuff.AppendLine(NameINDEX)
-
-                            v = v + 1
-                            strgCount = strgCount + 1
-                        End If
-                    End If
 
 
                     ' The UTF8 bytes are copied raw from the file into ConstantPool rather than
@@ -1023,6 +1009,18 @@ Public Class ClassEditor
                     PBarIn.Value = strlength
                 End If
 
+            Next
+
+            ' Once the whole pool is read, every UTF8 entry that some String constant points at
+            ' becomes a string row, in ascending pool order, the order Save reads the rows in.
+            For k = 1 To k1 - 1
+                If StringArray.Contains(CULng(UTFArray(k, 0))) Then
+                    PreviewArray(v, 0) = UTFArray(k, 0)
+                    PreviewArray(v, 1) = UTFArray(k, 1)
+                    UTF8StringOnlybuff.AppendLine(UTFArray(k, 1))
+                    v = v + 1
+                    strgCount = strgCount + 1
+                End If
             Next
 
             ' Copies data rows 1..v-1 into StringPreview as String() rows of [index, text],
@@ -1875,6 +1873,14 @@ Public Class ClassEditor
         ReadingBuff = 0
         NumberofMethod = 0
         Dim hg As Long
+        ' Only Code attributes are walked, so the pool index of the UTF8 entry "Code" is looked up
+        ' in ArrayUTF.
+        Dim CodeIndex As Long = 0
+        For Each s As String() In ArrayUTF
+            If s(1) = "Code" Then
+                CodeIndex = CLng(s(0))
+            End If
+        Next
         ' The walk ends when ReadingBuff lands exactly on MethodIndex, the count of method bytes
         ' stored by ClassOpenFun, checked before each method and after each attribute, so a class
         ' with no methods or a last method with no attributes ends too. Any wrong operand size
@@ -1897,11 +1903,17 @@ Public Class ClassEditor
 
                 Dim Lentoskip As Long
                 Dim strr As String
-                ' Every attribute is read with the Code attribute layout: name index (2), length
-                ' (4), max stack (2), max locals (2), code length (4), then the code bytes. This
-                ' step skips the name index.
+                ' A Code attribute is read with its layout: name index (2), length (4), max stack
+                ' (2), max locals (2), code length (4), then the code bytes. This step skips the
+                ' name index.
                 ReadingBuff += 2
                 Lentoskip = MethodC(ReadingBuff) * 16777216 + MethodC(ReadingBuff + 1) * 65536 + MethodC(ReadingBuff + 2) * 256 + MethodC(ReadingBuff + 3)
+                ' Any other attribute (Exceptions, Signature, Deprecated, ...) is passed over by
+                ' its length.
+                If MethodC(ReadingBuff - 2) * 256 + MethodC(ReadingBuff - 1) <> CodeIndex Then
+                    ReadingBuff += 4 + Lentoskip
+                    Continue For
+                End If
                 Dim lengthAttr As Integer = 0
                 Dim jvl As Integer = 0
 
@@ -2383,7 +2395,8 @@ Public Class ClassEditor
             Dim Tempreader1 As String = String.Empty
             Dim count As Integer = 1
             Dim MyUTF8Encoding As UTF8Encoding = New UTF8Encoding()
-            Do Until i = txtReader.BaseStream.Length
+            ' i can pass the length when the last record has no line break after it.
+            Do Until i >= txtReader.BaseStream.Length
                 Tempreader = ChrW(txtReader.Read())
                 i = i + 1
                 If i = txtReader.BaseStream.Length Then
@@ -2512,6 +2525,8 @@ Public Class ClassEditor
                 Exit Sub
             End If
         End If
+        ' SelectedPath is cleared first, because the dialog keeps the last path after a Cancel.
+        OpenFolderDialog1.SelectedPath = ""
         OpenFolderDialog1.ShowDialog()
         If OpenFolderDialog1.SelectedPath.ToString = "" Or OpenFolderDialog1.RootFolder.ToString = "OpenFolderDialog1" Then
             LBStatus.Content = "Folder Path not Selected"
