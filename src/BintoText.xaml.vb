@@ -262,8 +262,6 @@ Partial Public Class BintoText
 
             Else
                 Finalloop = 0
-                currentstring = ""
-                Finalloop = 0
                 For outerloop = 0 To TotalStrings - 1 Step Finalloop + 1
 
                     System.Windows.Forms.Application.DoEvents()
