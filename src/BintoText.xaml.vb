@@ -86,7 +86,7 @@ Partial Public Class BintoText
             Dim Current As Integer
 
 
-            BinReader = New BinaryReader(New FileStream(DecodeopenFile, FileMode.Open))
+            BinReader = New BinaryReader(New FileStream(DecodeopenFile, FileMode.Open, FileAccess.Read))
             ' These flags record which streams are open, so the Catch block closes only those.
             BinReaderclose = 1
             PBarIn.Visibility = Windows.Visibility.Visible
@@ -202,7 +202,7 @@ Partial Public Class BintoText
             If vartype = 1 Then
                 ' The reader was closed after reading the length table, so the file is opened
                 ' again for the text pass.
-                BinReader = New BinaryReader(New FileStream(DecodeopenFile, FileMode.Open))
+                BinReader = New BinaryReader(New FileStream(DecodeopenFile, FileMode.Open, FileAccess.Read))
                 BinReaderclose = 1
 
             Else
@@ -287,7 +287,7 @@ Partial Public Class BintoText
             End If
 
             If vartype <> 1 Then
-                BinReader = New BinaryReader(New FileStream(DecodeopenFile, FileMode.Open))
+                BinReader = New BinaryReader(New FileStream(DecodeopenFile, FileMode.Open, FileAccess.Read))
                 BinReaderclose = 1
             End If
             ' Appends the trailing two-byte words to the hex view, four hex digits each.

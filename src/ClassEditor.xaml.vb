@@ -257,7 +257,7 @@ Public Class ClassEditor
             Fldread.Remove(0, Fldread.Length)
             Mtdread.Remove(0, Mtdread.Length)
 
-            BinReader = New BinaryReader(New FileStream(input, FileMode.Open))
+            BinReader = New BinaryReader(New FileStream(input, FileMode.Open, FileAccess.Read))
             BinReaderclose = 1
             ' strlength tracks the number of bytes consumed, which is the current file offset. It
             ' drives the progress bar and the seek used for UTF8 entries.
@@ -912,7 +912,7 @@ Public Class ClassEditor
                     ' The UTF8 bytes are copied raw from the file into ConstantPool rather than
                     ' re-encoded from NameINDEX. That keeps the stored pool byte-exact whatever
                     ' the text decoding produced.
-                    BinReader = New BinaryReader(New FileStream(input, FileMode.Open))
+                    BinReader = New BinaryReader(New FileStream(input, FileMode.Open, FileAccess.Read))
                     BinReaderclose = 1
                     BinReader.BaseStream.Seek(TagNo2, SeekOrigin.Begin)
 

@@ -212,7 +212,7 @@ Public Partial Class Editors
             CName.Content = ""
             Tname.Text = ""
             LBtheme.Content = ""
-            BinReader = New BinaryReader(New FileStream(OpenFileDialog1.FileName, FileMode.Open))
+            BinReader = New BinaryReader(New FileStream(OpenFileDialog1.FileName, FileMode.Open, FileAccess.Read))
             BinReaderclose = 1
             BinReader.BaseStream.Seek(0, SeekOrigin.Begin)
             ' The first 12 bytes are kept verbatim, and ThmSave writes them back first.

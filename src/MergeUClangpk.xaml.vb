@@ -174,7 +174,7 @@ Class MergeUClangpk
             End If
             BinFileSave = OpenFileDialog1.FileName
             ' Opening the bin file, opening for reading purpose
-            BinReader = New BinaryReader(New FileStream(BinFileSave, FileMode.Open))
+            BinReader = New BinaryReader(New FileStream(BinFileSave, FileMode.Open, FileAccess.Read))
             BinReaderclose = 1
             Binread.Remove(0, Binread.Length)
 
@@ -358,7 +358,7 @@ Class MergeUClangpk
             ' two zero bytes and the bin section.
             If Normal.IsChecked = True Then
                 ' writing pb file
-                BinReader = New BinaryReader(New FileStream(PbFileSave, FileMode.Open))
+                BinReader = New BinaryReader(New FileStream(PbFileSave, FileMode.Open, FileAccess.Read))
                 BinReaderclose = 1
                 ' The stream length becomes hex, is padded to four digits and is split into two
                 ' bytes, high byte first. For example, 300 bytes gives "12C", then "012C", then 01
@@ -385,7 +385,7 @@ Class MergeUClangpk
                 binwriter.Write(Convert.ToByte("00"))
 
                 ' writing bk file
-                BinReader = New BinaryReader(New FileStream(BkFileSave, FileMode.Open))
+                BinReader = New BinaryReader(New FileStream(BkFileSave, FileMode.Open, FileAccess.Read))
                 BinReaderclose = 1
                 Strings = Encodemake2byte(Hex(BinReader.BaseStream.Length))
                 A = Integer.Parse(Strings.Substring(0, 2), System.Globalization.NumberStyles.HexNumber)
@@ -410,7 +410,7 @@ Class MergeUClangpk
             binwriter.Write(Convert.ToByte("00"))
 
             ' writing bin File
-            BinReader = New BinaryReader(New FileStream(BinFileSave, FileMode.Open))
+            BinReader = New BinaryReader(New FileStream(BinFileSave, FileMode.Open, FileAccess.Read))
             BinReaderclose = 1
             Strings = Encodemake2byte(Hex(BinReader.BaseStream.Length))
             Dim W As Integer = Integer.Parse(Strings.Substring(0, 2), System.Globalization.NumberStyles.HexNumber)

@@ -105,7 +105,7 @@ Class Resources
             ' File layout: byte 0 is the input-string flag and byte 1 the translation flag (1
             ' means UTF16, anything else one byte per character). Then come repeated pairs, each a
             ' count-prefixed input followed by a count-prefixed translation.
-            BinReader = New IO.BinaryReader(New IO.FileStream(Input, IO.FileMode.Open))
+            BinReader = New IO.BinaryReader(New IO.FileStream(Input, IO.FileMode.Open, IO.FileAccess.Read))
             BinReaderclose = 1
             BinReader.BaseStream.Seek(0, 0)
             ' An empty file gives a zero-length array, so indexing it throws and the catch reports

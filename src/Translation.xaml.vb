@@ -89,7 +89,7 @@ Class Translation
 
         Try
 
-            BinReader = New BinaryReader(New FileStream(Input, FileMode.Open))
+            BinReader = New BinaryReader(New FileStream(Input, FileMode.Open, FileAccess.Read))
             BinReaderclose = 1
 
             BinReader.BaseStream.Seek(0, SeekOrigin.Begin)
