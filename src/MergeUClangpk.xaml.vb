@@ -362,8 +362,9 @@ Class MergeUClangpk
                 BinReaderclose = 1
                 ' The stream length becomes hex, is padded to four digits and is split into two
                 ' bytes, high byte first. For example, 300 bytes gives "12C", then "012C", then 01
-                ' 2C. A two-byte prefix holds at most FFFF (65535).
-                Strings = Encodemake2byte(Hex(BinReader.BaseStream.Length))
+                ' 2C. A two-byte prefix holds at most FFFF (65535), so CUShort throws on a longer
+                ' file and the merge ends in the catch instead of writing a wrong prefix.
+                Strings = Encodemake2byte(Hex(CUShort(BinReader.BaseStream.Length)))
                 Dim A As Integer = Integer.Parse(Strings.Substring(0, 2), System.Globalization.NumberStyles.HexNumber)
                 Dim B As Integer = Integer.Parse(Strings.Substring(2, 2), System.Globalization.NumberStyles.HexNumber)
 
@@ -387,7 +388,7 @@ Class MergeUClangpk
                 ' writing bk file
                 BinReader = New BinaryReader(New FileStream(BkFileSave, FileMode.Open, FileAccess.Read))
                 BinReaderclose = 1
-                Strings = Encodemake2byte(Hex(BinReader.BaseStream.Length))
+                Strings = Encodemake2byte(Hex(CUShort(BinReader.BaseStream.Length)))
                 A = Integer.Parse(Strings.Substring(0, 2), System.Globalization.NumberStyles.HexNumber)
                 B = Integer.Parse(Strings.Substring(2, 2), System.Globalization.NumberStyles.HexNumber)
 
@@ -412,7 +413,7 @@ Class MergeUClangpk
             ' writing bin File
             BinReader = New BinaryReader(New FileStream(BinFileSave, FileMode.Open, FileAccess.Read))
             BinReaderclose = 1
-            Strings = Encodemake2byte(Hex(BinReader.BaseStream.Length))
+            Strings = Encodemake2byte(Hex(CUShort(BinReader.BaseStream.Length)))
             Dim W As Integer = Integer.Parse(Strings.Substring(0, 2), System.Globalization.NumberStyles.HexNumber)
             Dim Z As Integer = Integer.Parse(Strings.Substring(2, 2), System.Globalization.NumberStyles.HexNumber)
 

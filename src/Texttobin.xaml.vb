@@ -116,17 +116,18 @@ Partial Public Class TexttoBin
 
                 EncodeSaveFile = SaveFileDialog1.FileName
 
-                ' Marks the writer as open. Encoding checks this flag to send UTF-16 bytes to the
-                ' writer instead of the preview, and its error handler checks it to close the
-                ' writer.
-                SaveEncodeFileclose = 1
+                ' Marks the writer as open once it exists. Encoding checks this flag to send UTF-16
+                ' bytes to the writer instead of the preview, and both error handlers check it to
+                ' close the writer.
                 binwriter = New BinaryWriter(New FileStream(EncodeSaveFile, FileMode.OpenOrCreate))
+                SaveEncodeFileclose = 1
 
                 Dim stringcache As String
                 Dim stringcahe As String
                 ' Values are stored as two bytes, high first: Hex(300) is "12C", padded to "012C",
-                ' written as 01 2C.
-                stringcache = Encodemake2byte(Hex(EncodeStrings.Count))
+                ' written as 01 2C. A value over FFFF makes CUShort throw, so the save fails instead
+                ' of writing a wrong value.
+                stringcache = Encodemake2byte(Hex(CUShort(EncodeStrings.Count)))
                 binwriter.Write(CByte(&H0))
                 binwriter.Write(CByte(&H0))
                 Dim strang1 As Integer
@@ -149,7 +150,7 @@ Partial Public Class TexttoBin
                 ' count from Encoding.
                 If UTF16.IsChecked = True Then
                     'containing the total amount of characters
-                    stringcahe = Encodemake2byte(Hex(TotalCharacters))
+                    stringcahe = Encodemake2byte(Hex(CUShort(TotalCharacters)))
                     strang1 = Integer.Parse(stringcahe.Substring(0, 2), System.Globalization.NumberStyles.HexNumber)
                     strang2 = Integer.Parse(stringcahe.Substring(2, 2), System.Globalization.NumberStyles.HexNumber)
 
@@ -157,7 +158,7 @@ Partial Public Class TexttoBin
                     binwriter.Write(Convert.ToByte(strang2))
 
                 Else
-                    stringcahe = Encodemake2byte(Hex(BinfileSize))
+                    stringcahe = Encodemake2byte(Hex(CUShort(BinfileSize)))
                     strang1 = Integer.Parse(stringcahe.Substring(0, 2), System.Globalization.NumberStyles.HexNumber)
                     strang2 = Integer.Parse(stringcahe.Substring(2, 2), System.Globalization.NumberStyles.HexNumber)
 
@@ -197,7 +198,7 @@ Partial Public Class TexttoBin
                 ' Each entry is the line length in characters (String.Length), in UTF-8 mode as
                 ' well.
                 For a = 0 To EncodeStrings.Count - 1
-                    stringcahe = Encodemake2byte(Hex(EncodeStrings.Item(a)))
+                    stringcahe = Encodemake2byte(Hex(CUShort(EncodeStrings.Item(a))))
                     strang1 = Integer.Parse(stringcahe.Substring(0, 2), System.Globalization.NumberStyles.HexNumber)
                     strang2 = Integer.Parse(stringcahe.Substring(2, 2), System.Globalization.NumberStyles.HexNumber)
 
@@ -215,6 +216,10 @@ Partial Public Class TexttoBin
             End If
 
         Catch ex As Exception
+            If SaveEncodeFileclose = 1 Then
+                binwriter.Close()
+            End If
+            SaveEncodeFileclose = 0
             LBStatus.Content = "Error! Encoding not Supported "
             LBTotalChar.Content = "Error"
             LBTotalString.Content = "Error"
