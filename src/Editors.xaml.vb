@@ -181,10 +181,10 @@ Public Partial Class Editors
             If SaveDecodeFileclose = 1 Then
                 SaveDecodeFile.Close()
                 SaveDecodeFile.Dispose()
-                binwriter.Close()
+                binwriter?.Close()
                 If BinReaderclose = 1 Then
-                    BinReader1.Close()
-                    BinReader2.Close()
+                    BinReader1?.Close()
+                    BinReader2?.Close()
                 End If
                 SaveFileDialog1.FileName = ""
             End If
@@ -228,11 +228,9 @@ Public Partial Class Editors
             Dim LengthS As New StringBuilder()
             ThemeName = ""
             CompName = ""
-            ' This byte is the high byte of the two-byte name length. ReadString then treats the
-            ' low byte as its own 7-bit length prefix and reads that many UTF-8 bytes, so the read
-            ' matches the field only while the low byte is below 128.
-            Resbuffer = BinReader.ReadBytes(1) 'Length of String
-            ThemeName = BinReader.ReadString
+            ' The name is a two-byte big-endian length, then that many UTF-8 bytes.
+            Resbuffer = BinReader.ReadBytes(2) 'Length of String
+            ThemeName = System.Text.Encoding.UTF8.GetString(BinReader.ReadBytes(Resbuffer(0) * 256 + Resbuffer(1)))
             Tname.Text = ThemeName
             'Compname length and get lenth
             BinReader.BaseStream.Seek(12, SeekOrigin.Begin)
@@ -329,20 +327,18 @@ Public Partial Class Editors
             Dim L4 As Integer
             binwriter = New BinaryWriter(New FileStream(SaveFileDialog1.FileName, FileMode.OpenOrCreate))
             binwriter.Write(Tbuffer)
-            ' The zero byte is the high byte of the two-byte length. Write(String) then adds a
-            ' 7-bit length prefix and the UTF-8 bytes, so the pair reads back as 00 LL only while
-            ' the UTF-8 byte count is below 128. Example: "Blue" becomes 00 04 followed by four
-            ' bytes.
-            If Tname.Text.Length < 256 Then
-                binwriter.Write(CByte(0))
-            End If
-            binwriter.Write(Tname.Text)
-            ' CName.Content is an Object, so this Length test and the Write below bind late to the
-            ' String members at run time.
-            If CName.Content.Length < 256 Then
-                binwriter.Write(CByte(0))
-            End If
-            binwriter.Write(CName.Content)
+            ' The name is written as a two-byte big-endian length of its UTF-8 bytes, then the
+            ' bytes. Example: "Blue" becomes 00 04 followed by four bytes.
+            Dim NameBytes As Byte() = System.Text.Encoding.UTF8.GetBytes(Tname.Text)
+            binwriter.Write(CByte(NameBytes.Length \ 256))
+            binwriter.Write(CByte(NameBytes.Length Mod 256))
+            binwriter.Write(NameBytes)
+            ' The company goes back as the bytes it was read from, one per character from U+0000
+            ' to U+00FF, after the same two-byte length.
+            Dim CompBytes As Byte() = System.Text.Encoding.GetEncoding(28591).GetBytes(CStr(CName.Content))
+            binwriter.Write(CByte(CompBytes.Length \ 256))
+            binwriter.Write(CByte(CompBytes.Length Mod 256))
+            binwriter.Write(CompBytes)
             ' The layout is a two-byte big-endian length, then the raw bytes. Short lengths are
             ' written as 00 and the length; longer ones are split from four hex digits. Example:
             ' 300 gives Hex "12C", padded to "012C", which becomes bytes 01 2C. The field holds at
@@ -557,6 +553,9 @@ Public Partial Class Editors
             LBStatus.Content = "Manifest File Opened Successfuly"
             MFSave.IsEnabled = True
         Catch ex As Exception
+            If txtReaderclose = 1 Then
+                txtReader.Close()
+            End If
             MFStatus.Visibility = Windows.Visibility.Visible
             LBStatus.Content = "Error! File not Opened Properly, Try Again"
             MsgBox("Error! File not Opened Properly")
