@@ -446,6 +446,10 @@ Class Resources
 
             Dim file1 As New System.IO.StreamReader(ResInopenFile)
             Dim file2 As New System.IO.StreamReader(ResTransopenFile)
+            ' Create builds the table anew, so pairs from an earlier Create are dropped.
+            If OPNewRes.IsChecked = True Then
+                ResoursePreview.Clear()
+            End If
 
             Dim Rescalc1 As Integer = 0
             Dim ResRowCount As Integer
@@ -484,6 +488,8 @@ Class Resources
 
                 End If
             Next
+            file1.Close()
+            file2.Close()
 
             ' The upper bound is reduced by the skipped count so only filled rows are copied. In
             ' Add mode they go after the base file's pairs, and Save keeps that order.
@@ -588,7 +594,7 @@ Class Resources
 
             ' Big-endian with no byte order mark, the same byte order the decoder expects.
             Dim unicode As New System.Text.UnicodeEncoding(True, False)
-            Dim ascii As New System.Text.ASCIIEncoding()
+            Dim ascii As System.Text.Encoding = System.Text.Encoding.GetEncoding(28591)
 
             Dim stucode As String
             binwriter = New IO.BinaryWriter(New IO.FileStream(ResSaveFile, IO.FileMode.OpenOrCreate))
@@ -636,8 +642,9 @@ Class Resources
 
                 Else
 
-                    ' ASCIIEncoding writes one byte per character and replaces anything above 127
-                    ' with "?", so the prefix equals the byte count.
+                    ' Latin-1 writes one byte per character, the same U+0000 to U+00FF mapping the
+                    ' reader uses, and replaces anything above 255 with "?", so the prefix equals the
+                    ' byte count.
                     byts = ascii.GetBytes(s1)
                     stucode = Encodemake2byte(Hex(byts.Length))
                 End If
