@@ -2776,7 +2776,7 @@ Public Class ClassEditor
                 End If
             End If
         Next
-        Return True
+        Return False
     End Function
 
     Private Sub FilterCheck_Checked(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles FilterCheck.Checked

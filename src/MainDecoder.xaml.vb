@@ -6,7 +6,7 @@ Class MainDecoder
     End Sub
     Function DecoderMain()
         Dim A As New Microsoft.VisualBasic.ApplicationServices.ApplicationBase
-        Me.Title = "Decoder  " & A.Info.Version.ToString.Remove(5) & " Final Release (07062012)"
+        Me.Title = "Decoder  " & A.Info.Version.ToString(3) & " Final Release (07062012)"
         frame1.Content = New BintoText
         frame2.Content = New TexttoBin
         frame3.Content = New MergeUClangpk

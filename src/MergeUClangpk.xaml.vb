@@ -86,7 +86,7 @@ Class MergeUClangpk
             pb = txtReader.ReadToEnd
             TextBoxpb.Text = pb.TrimEnd
             txtReader.Close()
-            txtReaderclose = 1
+            txtReaderclose = 0
 
             BtnMerge.IsEnabled = True
             LBStatus.Content = "Now Click on Merge, to uclang File"

@@ -529,6 +529,7 @@ Class Translation
             LBTrans.Content = CStr(Trans)
             LBNotTrans.Content = CStr(Nottrans)
             GBResIn.IsEnabled = True
+            CancelBtn = False
 
         Catch ex As Exception
             If txtReaderclose = 1 Then
