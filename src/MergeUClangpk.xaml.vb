@@ -314,6 +314,12 @@ Class MergeUClangpk
 
     Private Sub BtnMerge_Click(sender As Object, e As EventArgs) Handles BtnMerge.Click
         Try
+            ' Focusing the version box clears it and leaving it empty puts the placeholder back,
+            ' while Merge stays on; neither may be written as the version.
+            If TextBoxvr.Text = "" Or TextBoxvr.Text = "Enter Version Here" Then
+                LBStatus.Content = "Please Enter Version Number First"
+                Exit Sub
+            End If
             SaveFileDialog1.Filter = "UCPK Files|*.PK"
             SaveFileDialog1.FileName = ""
             SaveFileDialog1.ShowDialog()
