@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Text.StringBuilder
 Imports System.Windows.Media.Effects
 Imports System.Windows.Threading.DispatcherTimer
-Imports System.Thread
+Imports System.Threading
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Media
