@@ -107,7 +107,7 @@ Class Resources
             ' count-prefixed input followed by a count-prefixed translation.
             BinReader = New IO.BinaryReader(New IO.FileStream(Input, IO.FileMode.Open, IO.FileAccess.Read))
             BinReaderclose = 1
-            BinReader.BaseStream.Seek(0, 0)
+            BinReader.BaseStream.Seek(0, IO.SeekOrigin.Begin)
             ' An empty file gives a zero-length array, so indexing it throws and the catch reports
             ' a format error.
             Resbuffer = BinReader.ReadBytes(1)

@@ -247,8 +247,7 @@ Partial Public Class TexttoBin
             BinfileSize = 0
             LBTotalChar.Content = ""
             LBTotalString.Content = ""
-            ' Visibility value 0 is Visible.
-            PBarIn.Visibility = 0
+            PBarIn.Visibility = Visibility.Visible
 
             Dim Barcount As Integer = 0
             'Variable Add
