@@ -282,7 +282,7 @@ Public Class ClassEditor
             Decodebuffer = BinReader.ReadBytes(2)
             strlength += 2
             PBarIn.Value = strlength
-            TagNo = CLng((Decodebuffer(Strg) * 256) + Decodebuffer(1))
+            TagNo = (Decodebuffer(Strg) * 256) + Decodebuffer(1)
             MinorVerbuff = Decodebuffer
             Gnread.Append("Minor Version : ")
             Gnread.Append(TagNo)
@@ -291,7 +291,7 @@ Public Class ClassEditor
             Decodebuffer = BinReader.ReadBytes(2)
             strlength += 2
             PBarIn.Value = strlength
-            TagNo = CLng((Decodebuffer(Strg) * 256) + Decodebuffer(1))
+            TagNo = (Decodebuffer(Strg) * 256) + Decodebuffer(1)
             MajorVerbuff = Decodebuffer
             Gnread.Append("Major Version : ")
             Gnread.Append(TagNo)
@@ -300,7 +300,7 @@ Public Class ClassEditor
             Decodebuffer = BinReader.ReadBytes(2)
             strlength += 2
             PBarIn.Value = strlength
-            TagNo = CLng((Decodebuffer(Strg) * 256) + Decodebuffer(1))
+            TagNo = (Decodebuffer(Strg) * 256) + Decodebuffer(1)
             ' The stored count is one more than the number of pool entries, because pool indices
             ' run from 1 to count - 1. For example, a stored 20 gives k = 19 entries.
             k = (TagNo - 1)
@@ -337,7 +337,7 @@ Public Class ClassEditor
                     ConstantPool(ConstentIndex) = bt
                     ConstentIndex += 1
                 Next
-                TagNo = CLng(Decodebuffer(Strg))
+                TagNo = Decodebuffer(Strg)
                 strlength += 1
 
 
@@ -894,7 +894,7 @@ Public Class ClassEditor
                         If SearchBox.Text <> "" Then
 
 
-                            If NameINDEX = SearchBox.Text.ToString Then
+                            If NameINDEX = SearchBox.Text Then
                                 foundSearch = True
                             End If
 
@@ -1213,7 +1213,7 @@ Public Class ClassEditor
                     FieldIndex += 1
                 Next
                 strlength += 2
-                TagNo = CLng((Decodebuffer(Strg) * 256) + Decodebuffer(1))
+                TagNo = (Decodebuffer(Strg) * 256) + Decodebuffer(1)
                 PBarIn.Value = strlength
 
                 FieldAttrC = CInt(TagNo)
@@ -1278,7 +1278,7 @@ Public Class ClassEditor
                     MethodIndex += 1
                 Next
                 strlength += 2
-                TagNo = CLng((Decodebuffer(Strg) * 256) + Decodebuffer(1))
+                TagNo = (Decodebuffer(Strg) * 256) + Decodebuffer(1)
                 Mtdread.Append("Method : ")
                 Mtdread.Append(bIndex)
                 Mtdread.Append(" :  ")
@@ -1308,7 +1308,7 @@ Public Class ClassEditor
                     MethodIndex += 1
                 Next
                 strlength += 2
-                TagNo = CLng((Decodebuffer(Strg) * 256) + Decodebuffer(1))
+                TagNo = (Decodebuffer(Strg) * 256) + Decodebuffer(1)
                 MethodAftrC = CInt(TagNo)
                 For j = 0 To MethodAftrC - 1
 
@@ -1567,7 +1567,7 @@ Public Class ClassEditor
                     For Each s As String() In StringPreview
                         System.Windows.Forms.Application.DoEvents()
                         If StringCount = count Then
-                            srg = CType(s(1), String)
+                            srg = s(1)
                             Num = CInt(s(0))
                             Exit For
                         End If
@@ -1597,14 +1597,14 @@ Public Class ClassEditor
                         count += 1
                         ' The original length, read from ConstantPool, moves readbuff past the old
                         ' prefix and bytes that are being replaced.
-                        Dim len As Integer = CLng((ConstantPool(CInt(readbuff)) * 256) + ConstantPool(readbuff + 1))
+                        Dim len As Integer = (ConstantPool(readbuff) * 256) + ConstantPool(readbuff + 1)
                         readbuff = readbuff + 2
                         readbuff = readbuff + len
                     Else
-                        Dim len As Integer = CLng((ConstantPool(CInt(readbuff)) * 256) + ConstantPool(readbuff + 1))
-                        binwriter.Write(ConstantPool(CInt(readbuff)))
+                        Dim len As Integer = (ConstantPool(readbuff) * 256) + ConstantPool(readbuff + 1)
+                        binwriter.Write(ConstantPool(readbuff))
                         readbuff = readbuff + 1
-                        binwriter.Write(ConstantPool(CInt(readbuff)))
+                        binwriter.Write(ConstantPool(readbuff))
                         readbuff = readbuff + 1
 
                         For k = 0 To len - 1 Step 1
@@ -1691,7 +1691,7 @@ Public Class ClassEditor
                 If LocletBox.Text <> "" Then
                     If LocletCount = k Then
                         Dim Temp As Integer
-                        Temp = System.Convert.ToInt16(LocletBox.Text.ToString)
+                        Temp = System.Convert.ToInt16(LocletBox.Text)
                         Dim hm As String = Encodemake2byte(Hex(Temp))
                         Dim a1 As Integer = Integer.Parse(hm.Substring(0, 2), System.Globalization.NumberStyles.HexNumber)
                         Dim a2 As Integer = Integer.Parse(hm.Substring(2, 2), System.Globalization.NumberStyles.HexNumber)
@@ -1938,41 +1938,41 @@ Public Class ClassEditor
                         ' Only the exact values below count as a locale number.
                         Dim LeginWord As Long = MethodC(ReadingBuff) * 256 + MethodC(ReadingBuff + 1)
                         ReadingBuff += 2
-                        If LeginWord.ToString = 2052 Then
+                        If LeginWord = 2052 Then
                             ' ReadingBuff is already past the two operand bytes, so subtracting 2
                             ' gives the offset of the high byte that Save replaces.
                             LocletCount = ReadingBuff - 2
                             LocletBox.Text = "2052"
                             FoundB = True
-                        ElseIf LeginWord.ToString = 1033 Then
+                        ElseIf LeginWord = 1033 Then
                             LocletCount = ReadingBuff - 2
                             LocletBox.Text = "1033"
                             FoundB = True
-                        ElseIf LeginWord.ToString = 1057 Then
+                        ElseIf LeginWord = 1057 Then
                             LocletCount = ReadingBuff - 2
                             LocletBox.Text = "1057"
                             FoundB = True
 
 
-                        ElseIf LeginWord.ToString = 1049 Then
+                        ElseIf LeginWord = 1049 Then
                             LocletCount = ReadingBuff - 2
                             LocletBox.Text = "1049"
                             FoundB = True
 
 
-                        ElseIf LeginWord.ToString = 1066 Then
+                        ElseIf LeginWord = 1066 Then
                             LocletCount = ReadingBuff - 2
                             LocletBox.Text = "1066"
                             FoundB = True
 
 
-                        ElseIf LeginWord.ToString = 16393 Then
+                        ElseIf LeginWord = 16393 Then
                             LocletCount = ReadingBuff - 2
                             LocletBox.Text = "16393"
                             FoundB = True
 
 
-                        ElseIf LeginWord.ToString = 14345 Then
+                        ElseIf LeginWord = 14345 Then
                             LocletCount = ReadingBuff - 2
                             LocletBox.Text = "14345"
                             FoundB = True
@@ -2335,7 +2335,7 @@ Public Class ClassEditor
                     For Each s As String() In ArrayUTF
                         System.Windows.Forms.Application.DoEvents()
                         If index6 = UTFCount Then
-                            strg = CType(s(1), String)
+                            strg = s(1)
                             Num = CInt(s(0))
                             Exit For
                         End If
@@ -2387,7 +2387,7 @@ Public Class ClassEditor
             StringPreview.Clear()
             ArrayUTF.Clear()
             ' The text length in bytes bounds the number of rows, plus the header row at 0.
-            ReDim TextArray(CInt((txtReader.BaseStream.Length)), 1)
+            ReDim TextArray(txtReader.BaseStream.Length, 1)
             TextArray(0, 0) = "Index"
             TextArray(0, 1) = "String"
             DGString.ItemsSource = TempArraypre
@@ -2528,7 +2528,7 @@ Public Class ClassEditor
         ' SelectedPath is cleared first, because the dialog keeps the last path after a Cancel.
         OpenFolderDialog1.SelectedPath = ""
         OpenFolderDialog1.ShowDialog()
-        If OpenFolderDialog1.SelectedPath.ToString = "" Or OpenFolderDialog1.RootFolder.ToString = "OpenFolderDialog1" Then
+        If OpenFolderDialog1.SelectedPath = "" Or OpenFolderDialog1.RootFolder.ToString = "OpenFolderDialog1" Then
             LBStatus.Content = "Folder Path not Selected"
             Exit Sub
         End If
@@ -2539,7 +2539,7 @@ Public Class ClassEditor
         Dim ext As String
 
 
-        SourceFolder = OpenFolderDialog1.SelectedPath.ToString
+        SourceFolder = OpenFolderDialog1.SelectedPath
         StringPreview.Clear()
         ArrayUTF.Clear()
         DGString.ItemsSource = TempArraypre
@@ -2560,7 +2560,7 @@ Public Class ClassEditor
             Dim ParentItem As New TreeViewItem()
             Dim strg As String = SourceFolder.Substring(SourceFolder.LastIndexOf("\") + 1)
             If strg.Length > 30 Then
-                strg = strg.ToString.Remove(30) + " ...."
+                strg = strg.Remove(30) + " ...."
             End If
             GBClass.Header = strg
             ParentItem.Header = "Following Class Files Have Strings"
@@ -2572,7 +2572,7 @@ Public Class ClassEditor
 
             ' Directory.GetFiles without a search option lists only the top folder, so subfolders
             ' are not scanned.
-            For Each dstr In IO.Directory.GetFiles(OpenFolderDialog1.SelectedPath.ToString)
+            For Each dstr In IO.Directory.GetFiles(OpenFolderDialog1.SelectedPath)
                 System.Windows.Forms.Application.DoEvents()
 
                 If tabUnload = True Then

@@ -208,7 +208,7 @@ Class MergeUClangpk
 			' The fifth byte selects the layout. With 1, two more 16-bit fields follow and then
 			' 2-byte units run to end of file. With any other value, one 16-bit count follows,
 			' then that many single bytes, then 2-byte units.
-			Select Case CInt(Decodebuffer(0))
+			Select Case Decodebuffer(0)
 				Case 1
 					CurrentStrings = Decodebuffer(0)
 					Binread.Append(Encodemake1byte(Hex(CurrentStrings)))
@@ -546,8 +546,8 @@ Class MergeUClangpk
 	''' previews are cleared.
 	''' </summary>
 	Private Sub Normal_Checked(sender As Object, e As System.Windows.RoutedEventArgs) Handles Normal.Checked
-		If Not TextBoxvr.Text.ToString = "" Then
-			If Not TextBoxvr.Text.ToString = "Enter Version Here" Then
+		If Not TextBoxvr.Text = "" Then
+			If Not TextBoxvr.Text = "Enter Version Here" Then
 				BtnBK.IsEnabled = True
 				TextBoxbk.Text = ""
 				TextBoxadd.Text = ""
@@ -598,8 +598,8 @@ Class MergeUClangpk
         TextBoxbk.Text = "*** N/A ***"
         TextBoxadd.Text = "*** N/A ***"
 
-        If Not TextBoxvr.Text.ToString = "" Then
-            If Not TextBoxvr.Text.ToString = "Enter Version Here" Then
+        If Not TextBoxvr.Text = "" Then
+            If Not TextBoxvr.Text = "Enter Version Here" Then
                 BtnBin.IsEnabled = True
                 BtnBK.IsEnabled = False
                 Btnpb.IsEnabled = False

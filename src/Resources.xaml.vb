@@ -656,7 +656,7 @@ Class Resources
                 binwriter.Write(Convert.ToByte(LSB))
 
                 For Each buffer In byts
-                    binwriter.Write(Convert.ToByte(buffer))
+                    binwriter.Write(buffer)
                 Next
 
 
@@ -678,7 +678,7 @@ Class Resources
                 binwriter.Write(Convert.ToByte(LSB))
 
                 For Each buffer In byts
-                    binwriter.Write(Convert.ToByte(buffer))
+                    binwriter.Write(buffer)
                 Next
 
             Next

@@ -355,7 +355,7 @@ Partial Public Class TexttoBin
                     For Each byteVal As Byte In encbuffer16
                         If SaveEncodeFileclose = 1 Then
 
-                            binwriter.Write(Convert.ToByte(byteVal))
+                            binwriter.Write(byteVal)
 
                         Else
 
