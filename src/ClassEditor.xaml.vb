@@ -239,7 +239,7 @@ Public Class ClassEditor
             Dim Strg, FullCount As Integer
             strgCount = 0
             Dim FieldAttrC, MethodCount, MethodAftrC As Integer
-            Dim NameINDEX, AccessFlast, ClassName, NameInterface As String
+            Dim NameINDEX, ClassName, NameInterface As String
             Dim PreviewArray(,) As String
             Dim UTFArray(,) As String
 
@@ -1463,15 +1463,12 @@ Public Class ClassEditor
                 binwriter.Write(MajorVerbuff(k))
             Next
             k = 0
-            Dim CP As Long
-            CP = CLng((ContantCountbuff(0) * 256) + ContantCountbuff(1))
             For k = 0 To ContantCountbuff.Count - 1
                 binwriter.Write(ContantCountbuff(k))
             Next
             Dim nextbuff As Long = 0
             Dim index6 As Long = 0
             Dim readbuff As Long = 0
-            Dim Writebuff As Long = 0
 
             ' Replays the stored constant pool entry by entry, keyed on each tag byte. The byte
             ' count copied after each tag has to equal what ClassOpenFun stored for that tag in
@@ -1868,10 +1865,7 @@ Public Class ClassEditor
         Dim ReadingBuff As Long
         Dim FoundLet As Boolean = False
         Dim FoundB As Boolean = False
-        Dim NumberofMethod As Long
-        Dim NameofLet As String = String.Empty
         ReadingBuff = 0
-        NumberofMethod = 0
         Dim hg As Long
         ' Only Code attributes are walked, so the pool index of the UTF8 entry "Code" is looked up
         ' in ArrayUTF.
@@ -1886,7 +1880,6 @@ Public Class ClassEditor
         ' with no methods or a last method with no attributes ends too. Any wrong operand size
         ' below leaves it out of step.
         Do While FoundLet = False And ReadingBuff <> MethodIndex
-            NumberofMethod = NumberofMethod + 1
             System.Windows.Forms.Application.DoEvents()
             ' The first three reads skip access flags, name index and descriptor index. The fourth
             ' leaves hg as the method's attribute count.
@@ -1902,7 +1895,6 @@ Public Class ClassEditor
             For k As Integer = 0 To hg - 1 Step 1
 
                 Dim Lentoskip As Long
-                Dim strr As String
                 ' A Code attribute is read with its layout: name index (2), length (4), max stack
                 ' (2), max locals (2), code length (4), then the code bytes. This step skips the
                 ' name index.
@@ -1914,7 +1906,6 @@ Public Class ClassEditor
                     ReadingBuff += 4 + Lentoskip
                     Continue For
                 End If
-                Dim lengthAttr As Integer = 0
                 Dim jvl As Integer = 0
 
                 Dim codelengths As Long
@@ -2193,7 +2184,6 @@ Public Class ClassEditor
                 ' A, the code ends at A + 14 + code_length and the attribute ends at A + 6 +
                 ' length. That leaves length - code_length - 8 bytes, as computed here.
                 ReadingBuff += Lentoskip - (codelengths + 8)
-                NumberofMethod = NumberofMethod
                 If ReadingBuff = MethodIndex Then
                     FoundLet = True
 
@@ -2213,7 +2203,6 @@ Public Class ClassEditor
     Private Function CheckthisClass(ByVal Input As String) As String
         Dim ReadingBuff As Long
         Dim Cntr As Boolean = False
-        Dim CntrM As Boolean = False
         Dim Cntr1 As Boolean = False
         Dim ReadingM As Long
         Dim ReadingM1 As Long
@@ -2329,14 +2318,11 @@ Public Class ClassEditor
                     ReadingBuff += 2
                     ReadingBuff += (TagNo1)
                     Dim index6 As Long = 0
-                    Dim Num As Integer = 0
-                    Dim UTFen As New UTF8Encoding()
 
                     For Each s As String() In ArrayUTF
                         System.Windows.Forms.Application.DoEvents()
                         If index6 = UTFCount Then
                             strg = s(1)
-                            Num = CInt(s(0))
                             Exit For
                         End If
                         index6 = index6 + 1

@@ -93,7 +93,6 @@ Public Partial Class Editors
             ' FileShare.None keeps other readers and writers off the file while it is read.
             Dim s As New FileStream(Input, FileMode.Open, FileAccess.Read, FileShare.None)
             txtReaderclose = 1
-            Dim hrow As DataRow = pbtab.NewRow()
             txtReader = New StreamReader(s, System.Text.Encoding.UTF8)
             txtReaderclose = 1
             If RBCN.IsChecked = True Then
@@ -114,7 +113,6 @@ Public Partial Class Editors
             PBSave.IsEnabled = True
         Catch ex As Exception
             PBstring.AppendLine(Encoderead)
-            PVStrings.ToArray()
             LBStatus.Content = "Error! File not Opened Properly, Try Again"
             System.Windows.Forms.MessageBox.Show("Error! File not Opened Properly, Try Again")
         End Try
@@ -140,7 +138,6 @@ Public Partial Class Editors
             LoadPB(PBopenFile)
         Catch ex As Exception
             PBstring.AppendLine(Encoderead)
-            PVStrings.ToArray()
             LBStatus.Content = "Error! File not Opened Properly, Try Again"
             System.Windows.Forms.MessageBox.Show("Error! File not Opened Properly, Try Again")
         End Try
@@ -225,7 +222,6 @@ Public Partial Class Editors
             Dim fileLength As Long = BinReader.BaseStream.Length
             Dim Pos As Integer = 0
             Dim Length As Integer = 0
-            Dim LengthS As New StringBuilder()
             ThemeName = ""
             CompName = ""
             ' The name is a two-byte big-endian length, then that many UTF-8 bytes.

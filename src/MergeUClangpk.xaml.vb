@@ -37,7 +37,6 @@ Class MergeUClangpk
 	''' </summary>
 	Private Function LoadTab()	' Loading Tab
 		loadbool = True	' on load flag => true
-		Dim st As String = ""
 		StartCount = 0	' in start, version not written
 		TextBoxvr.Foreground = Windows.Media.Brushes.Red	' red fore color
 		TextBoxvr.FontWeight = Windows.FontWeights.Bold	' bold char

@@ -67,8 +67,6 @@ Class Resources
         Dim InChar As String = Input
         Try
 
-            Dim i As Integer = 0
-            Dim j As Integer = ResoursePreview.Count
             For Each item In ResoursePreview
                 ' Pumps Windows messages so the interface stays responsive during long lists.
                 System.Windows.Forms.Application.DoEvents()
@@ -118,7 +116,6 @@ Class Resources
             Dim e1 As String = "0" 'Character Preset Set to 0
             Dim e2 As String = "0" 'Character Preset Set to 0
             Dim es As String = ""
-            Dim es1 As String = ""
             Dim i As Integer = 0
             Dim j As Integer = 0
             ' Row 0 holds the column headers and pairs start at row 1. Every pair takes at least
@@ -310,7 +307,6 @@ Class Resources
                 ResstringIn.AppendLine(Resread)
                 TotalCharacters = TotalCharacters + Resread.Length
                 ResStringsIn.Add(CStr(Resread.Length))
-                ResStringsIn.ToArray()
                 PBarIn1.Value = ec
 
             End While
@@ -394,7 +390,6 @@ Class Resources
                 ResstringTrans.AppendLine(Resread)
                 TotalCharacters = TotalCharacters + Resread.Length
                 ResStringsTrans.Add(CStr(Resread.Length))
-                ResStringsTrans.ToArray()
                 PBarIn2.Value = ec
             End While
             txtReader.Close()
@@ -600,10 +595,8 @@ Class Resources
             binwriter = New IO.BinaryWriter(New IO.FileStream(ResSaveFile, IO.FileMode.OpenOrCreate))
             ' This flag also tracks the writer, so the catch knows to close it.
             BinReaderclose = 1
-            Dim i As Integer = 0
             Dim byts() As Byte 'Holds the Byte array from Input String
             Dim buffer As Byte 'Holds each Byte
-            Dim ResLSB, ResMSB As String 'High and Low values of Byte
             Dim LSB, MSB As Integer
             Dim ResType1, ResType2 As String
 

@@ -178,8 +178,6 @@ Partial Public Class TexttoBin
                     ' characters are written and the line boundaries come from the length table
                     ' that follows.
                     For strc As Integer = 0 To Storestring.Length - 1
-                        Dim aStr As String = CStr(Storestring.Chars(strc))
-
                         binwriter.Write(Storestring(strc))
                     Next
 
@@ -295,7 +293,6 @@ Partial Public Class TexttoBin
 
                 'Stores the length of each line up as elements in an array
                 EncodeStrings.Add(CStr(Encoderead.Length))
-                EncodeStrings.ToArray()
 
                 PBarIn.Value = Barcount
                 'Variable Add

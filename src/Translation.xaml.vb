@@ -70,10 +70,7 @@ Class Translation
 
     Private Function ResOpenFile(ByVal Input As String) As String
 
-        Dim mbin As Integer
         Dim malltext(,) As String
-        Dim me1 As Integer
-        Dim me2 As Integer
         Dim mdeclintresbuffer As Integer
         Dim mdeclstrresbuffer As String
         Dim mdeclstrresbuffer1 As String
@@ -84,8 +81,6 @@ Class Translation
         Dim maxrecord As Integer
         Dim mdata As Integer
         Dim mi As Integer
-        Dim mk As Integer
-        Dim ml As Integer
 
         Try
 
@@ -101,10 +96,7 @@ Class Translation
             mdeclstrresbuffer1 = "0"
             mdeclstrresbuffer2 = ""
             mdeclstrresbuffer = ""
-            me2 = 0
-            me1 = 0
             mdeclintresbuffer = 0
-            ml = 0
 
             ' Every record takes at least 4 bytes for its two length fields, so the stream length
             ' is an upper bound on the number of rows. Row 0 holds the column labels.
@@ -226,20 +218,11 @@ Class Translation
 
         Dim lookinstr As String
         Dim outstr As String
-        Dim indata As String
         Dim txtstr() As String
-        Dim mresources1 As Integer
-        Dim mresources2 As Integer
-        Dim ILen As Integer
-        Dim IndexStr As Integer
-        Dim mreplace As Integer
         Dim outstr1 As String
-        Dim outstr2 As String
 
         lookinstr = Input
         Try
-            ILen = 0
-            IndexStr = ResoursePreview.Count
 
             For Each Linfo1 In ResoursePreview
                 ' DoEvents inside the scan lets a Cancel click be processed during long lookups.
@@ -248,7 +231,6 @@ Class Translation
                 txtstr = Linfo1
                 outstr = txtstr(0)
                 If outstr = lookinstr Then
-                    ILen = 1
                     outstr1 = txtstr(1)
                     Trans = Trans + 1
                     Return outstr1
@@ -362,7 +344,6 @@ Class Translation
             ' output of the latest file.
             TTransstring = New Text.StringBuilder
             NTransstring = New Text.StringBuilder
-            Dim InTrans As New Text.StringBuilder
 
             If SaveTransFileclose = 1 Then
                 binwriter = New BinaryWriter(New FileStream(TransopenFile, FileMode.OpenOrCreate))
@@ -421,8 +402,6 @@ Class Translation
                         TransRead = ""
                     End If
 
-                    InTrans.AppendLine(TransRead)
-
                     LBTrIn.Text = TransRead
                     ' ExitSub is cleared before each lookup so that only a failure in this lookup
                     ' stops the run.
@@ -453,7 +432,6 @@ Class Translation
                     LBTrOut.Text = TransRead
                     TTransstring.AppendLine(TransRead)
                     TransStrings.Add(CStr(TransRead.Length))
-                    TransStrings.ToArray()
                     ' One entry is added to TransStrings per line processed, so its Count tracks
                     ' progress against ProgressBar.Maximum.
                     ProgressBar.Value = TransStrings.Count
