@@ -74,7 +74,7 @@ Partial Public Class BintoText
             Decodebuffer = Nothing
 
 
-            Dim e10 As Integer = 0
+            Dim TableOffset As Integer = 0
             Dim currentstring As String = ""
             Dim Singlestring As String = ""
             Dim stringtotal As Integer
@@ -138,7 +138,7 @@ Partial Public Class BintoText
 
                 ' UTF-16 text starts after a 9-byte header, so the length table starts at byte
                 ' count + 9. For example, 10 bytes of text puts the table at offset 19.
-                e10 = TotalCharacters + 9
+                TableOffset = TotalCharacters + 9
 
 
             Else
@@ -176,7 +176,7 @@ Partial Public Class BintoText
                 Current = 0
                 ' UTF-8 text starts after a 7-byte header, so the length table starts at byte
                 ' count + 7.
-                e10 = TotalCharacters + 7
+                TableOffset = TotalCharacters + 7
 
             End If
 
@@ -186,12 +186,12 @@ Partial Public Class BintoText
 
             ' Each two-byte big-endian word from here to end of file is taken as the length of one
             ' string, in stored order.
-            BinReader.BaseStream.Seek(e10, SeekOrigin.Begin)
+            BinReader.BaseStream.Seek(TableOffset, SeekOrigin.Begin)
             While BinReader.PeekChar <> -1
                 Decodebuffer = BinReader.ReadBytes(2)
 
                 ' This reuses TotalCharacters, so after the loop it holds the last length entry;
-                ' the table's offset stays in e10.
+                ' the table's offset stays in TableOffset.
                 TotalCharacters = Decodebuffer(0) * 256 + Decodebuffer(1)
                 Decodearray.Add(TotalCharacters)
 
@@ -291,7 +291,7 @@ Partial Public Class BintoText
                 BinReaderclose = 1
             End If
             ' Appends the trailing two-byte words to the hex view, four hex digits each.
-            BinReader.BaseStream.Seek(e10, SeekOrigin.Begin)
+            BinReader.BaseStream.Seek(TableOffset, SeekOrigin.Begin)
             While BinReader.PeekChar <> -1
                 Decodebuffer = BinReader.ReadBytes(2)
 

@@ -589,7 +589,7 @@ Class Resources
 
             ' Big-endian with no byte order mark, the same byte order the decoder expects.
             Dim unicode As New System.Text.UnicodeEncoding(True, False)
-            Dim ascii As System.Text.Encoding = System.Text.Encoding.GetEncoding(28591)
+            Dim latin1 As System.Text.Encoding = System.Text.Encoding.GetEncoding(28591)
 
             Dim stucode As String
             binwriter = New IO.BinaryWriter(New IO.FileStream(ResSaveFile, IO.FileMode.OpenOrCreate))
@@ -638,7 +638,7 @@ Class Resources
                     ' Latin-1 writes one byte per character, the same U+0000 to U+00FF mapping the
                     ' reader uses, and replaces anything above 255 with "?", so the prefix equals the
                     ' byte count.
-                    byts = ascii.GetBytes(s1)
+                    byts = latin1.GetBytes(s1)
                     stucode = Encodemake2byte(Hex(byts.Length))
                 End If
                 ' The padded four-digit hex is split into two bytes, high byte first. A count of
@@ -662,7 +662,7 @@ Class Resources
 
                 Else
 
-                    byts = ascii.GetBytes(s2)
+                    byts = latin1.GetBytes(s2)
                     stucode = Encodemake2byte(Hex(byts.Length))
                 End If
                 MSB = Int32.Parse(stucode.Substring(0, 2), System.Globalization.NumberStyles.HexNumber)
